@@ -30,7 +30,7 @@ Public Class FormImportInfo
         ' If Init fails, the form is never shown and importer is set to Nothing. Both RunImport
         ' overloads then do nothing, and timer is never created.
         Dim init As ConnError = importer.Init(Me.outlookNamespace)
-        If init <> ConnError.NO_ERROR Then
+        If init <> ConnError.None Then
             MessageBox.Show(importer.getErrorMessage(init))
             If Me.outlookNamespace IsNot Nothing Then
                 Marshal.ReleaseComObject(Me.outlookNamespace)

@@ -1,0 +1,9 @@
+Public Enum ConnError
+    None
+    OutlookImportDeactivated
+    OutlookNotConnected
+    UmaImportFolderIsNothing
+    UmaWrongCredentials
+    UmaSocketError
+    Unknown
+End Enum
