@@ -62,7 +62,7 @@ Public NotInheritable Class DES
                     Dim myRnd As Integer = CInt(BitConverter.ToUInt32(rndBytes, 0) Mod CUInt(myGuidString.Length))
                     key.Append(myGuidString.Substring(myRnd, 1))
                     I = I + 1
-                Loop While I <= 8
+                Loop While I <= 24
             End Using
             PluginSettings.Instance.CryptKey = key.ToString
         End If

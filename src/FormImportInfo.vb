@@ -94,10 +94,9 @@ Public Class FormImportInfo
             }
             If recursive Then
                 Try
-                    ' The top folder counts all its items, while subfolders count only mail
-                    ' classes. Example: 10 items plus subfolders with 3 and 4 mails gives 17. If
-                    ' this fails, the count and the folder list stay partial.
-                    totalCount = folder.Items.Count
+                    ' The top folder and its subfolders count only mail classes. If this fails,
+                    ' the count and the folder list stay partial.
+                    totalCount = getEmailsCountInFolder(folder)
                     loadSubFolder(flist, folder.Folders, totalCount)
                 Catch ex As System.Exception
                     DebugData.Instance.AddMessage(ex.Message)

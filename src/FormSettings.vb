@@ -190,7 +190,7 @@ Public Class FormSettings
     Private Sub refreshUserDbInfo()
 
         serverResponse = New UserInfo
-        Dim serverIP As String = txtUmaIPAddress.Text
+        Dim serverIP As String = Me.Invoke(Function() txtUmaIPAddress.Text)
         Dim noConnection As String = "Can't connect to host."
 
         If System.Globalization.CultureInfo.CurrentCulture.TwoLetterISOLanguageName.ToLower = "de" Then
@@ -203,14 +203,15 @@ Public Class FormSettings
         Dim urlRequest As String = "https://" & serverIP & "/getuserdbinfo"
 
         Try
-            Dim client As WebClient = New WebClient(30000)
-            'ignore invalid ssl certificate error
-            Net.ServicePointManager.ServerCertificateValidationCallback =
-                    New Net.Security.RemoteCertificateValidationCallback(AddressOf Uma.AcceptAllCertifications)
-            Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.SystemDefault
+            Using client As WebClient = New WebClient(30000)
+                'ignore invalid ssl certificate error
+                Net.ServicePointManager.ServerCertificateValidationCallback =
+                        New Net.Security.RemoteCertificateValidationCallback(AddressOf Uma.AcceptAllCertifications)
+                Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.SystemDefault
 
-            Dim content As String = client.DownloadString(urlRequest)
-            serverResponse = Newtonsoft.Json.JsonConvert.DeserializeObject(Of UserInfo)(content)
+                Dim content As String = client.DownloadString(urlRequest)
+                serverResponse = Newtonsoft.Json.JsonConvert.DeserializeObject(Of UserInfo)(content)
+            End Using
 
         Catch ex As Exception
             DebugData.Instance.AddMessage("refreshUserDbInfo() Exception: " + ex.ToString())
@@ -220,7 +221,7 @@ Public Class FormSettings
             DebugData.Instance.AddMessage(urlRequest & ": " & serverResponse.userdb & ", " & serverResponse.authtype)
         Else
             fetching = False
-            MessageBox.Show(noConnection)
+            Me.Invoke(Sub() MessageBox.Show(noConnection))
             DebugData.Instance.AddMessage(urlRequest & ": no /getuserdbinfo response")
         End If
 

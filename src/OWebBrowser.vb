@@ -47,7 +47,7 @@ Partial Public Class OWebBrowser
         If TypeOf expl Is AddinExpress.MSO.IOleWindow Then
             CType(expl, IOleWindow).GetWindow(wnd)
         End If
-        Marshal.ReleaseComObject(expl)
+        If expl IsNot Nothing Then Marshal.ReleaseComObject(expl)
         Return wnd
     End Function
 
@@ -232,10 +232,11 @@ Partial Public Class OWebBrowser
         Catch ex As Exception
             DebugData.Instance.AddMessage("")
             DebugData.Instance.AddMessage(ex.Message)
+            Return False
+        Finally
             If htmlWindow2 IsNot Nothing Then
                 Marshal.ReleaseComObject(htmlWindow2)
             End If
-            Return False
         End Try
     End Function
 
@@ -539,10 +540,11 @@ Partial Public Class OWebBrowser
         Catch ex As Exception
             DebugData.Instance.AddMessage("")
             DebugData.Instance.AddMessage(ex.Message)
+            Return False
+        Finally
             If htmlWindow2 IsNot Nothing Then
                 Marshal.ReleaseComObject(htmlWindow2)
             End If
-            Return False
         End Try
 
         ' Reached on timeout, or on any state other than "success" or "error" after the loop.
@@ -574,6 +576,7 @@ Partial Public Class OWebBrowser
         Dim token As String = htmlWindow2.document.Script.GetType.InvokeMember("myToken",
                                                                           BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.GetProperty,
                                                                           Nothing, htmlWindow2.document.Script, Nothing).ToString
+        Marshal.ReleaseComObject(htmlWindow2)
 
         Return Uma.downloadEmlFromUma(sessionId, token, uid, folder, uma_host)
     End Function
@@ -745,8 +748,8 @@ Partial Public Class OWebBrowser
     End Function
 
     ''' <summary>
-    ''' Returns True on every path. Failures, including the absence of any folder with a web view,
-    ''' are reported only by a message box.
+    ''' Returns False after a failure, including the absence of any folder with a web view, which
+    ''' a message box reports.
     ''' </summary>
     Private Function CheckOutlookToday() As Boolean
         Try
@@ -777,7 +780,7 @@ Partial Public Class OWebBrowser
             End If
         Catch ex As Exception
             MessageBox.Show("Check Outlook Today error")
-
+            Return False
         End Try
 
 
@@ -935,9 +938,9 @@ Partial Public Class OWebBrowser
     End Function
 
     Private Function outlookMinorVersionAsInteger() As Integer
-        ' IndexOf(".", IndexOf(".")) finds the first dot again, so the length is the first dot's
-        ' index minus one. For "16.0.5000.1000" that reads 1 character from index 3, giving 0.
-        Return Convert.ToInt32(OutlookApp.Version.Substring(OutlookApp.Version.IndexOf(".") + 1, OutlookApp.Version.IndexOf(".", OutlookApp.Version.IndexOf(".")) - 1))
+        ' Takes the part between the first and the second dot, for example "16.0.5000.1000"
+        ' gives 0.
+        Return Convert.ToInt32(OutlookApp.Version.Substring(OutlookApp.Version.IndexOf(".") + 1, OutlookApp.Version.IndexOf(".", OutlookApp.Version.IndexOf(".") + 1) - OutlookApp.Version.IndexOf(".") - 1))
     End Function
 
 End Class

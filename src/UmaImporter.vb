@@ -62,6 +62,7 @@ Public Class UmaImporter
                 rdoFolder = session.GetRDOObjectFromOutlookObject(folder, Type.Missing)
             Catch oe As Exception
                 DebugData.Instance.AddMessage(oe.Message)
+                System.Runtime.InteropServices.Marshal.ReleaseComObject(session)
                 Return
             End Try
 
@@ -131,9 +132,11 @@ Public Class UmaImporter
             Dim message As MimeMessage = MimeMessage.Load(tmpName)
             Dim uid As UniqueId = New UniqueId
             If umaImportFolder IsNot Nothing Then
-                uid = umaImportFolder.Append(message).Value
+                uid = umaImportFolder.Append(message).GetValueOrDefault()
             Else
                 DebugData.Instance.AddMessage("Import folder in UMA is null.")
+                failedCnt += 1
+                File.Delete(tmpName)
                 Return ImportError.ImportFolderNotFound
             End If
 
@@ -151,32 +154,32 @@ Public Class UmaImporter
             retVal = parseCommandErrorResponse(ex.ResponseText)
 
             If retVal <> ImportError.AppendFailed And retVal <> ImportError.None Then
-                recordError(My.Resources.Resources.err_email_upload_failed_license_error, My.Resources.Resources.subject & mail.Subject & My.Resources.Resources.sender & mail.Sender.SMTPAddress)
+                recordError(My.Resources.Resources.err_email_upload_failed_license_error, My.Resources.Resources.subject & mail.Subject & My.Resources.Resources.sender & mail.Sender?.SMTPAddress)
             Else
-                recordError(My.Resources.Resources.err_email_upload_failed, My.Resources.Resources.subject & mail.Subject & My.Resources.Resources.sender & mail.Sender.SMTPAddress)
+                recordError(My.Resources.Resources.err_email_upload_failed, My.Resources.Resources.subject & mail.Subject & My.Resources.Resources.sender & mail.Sender?.SMTPAddress)
             End If
 
         Catch ex As MailKit.ServiceNotConnectedException
             DebugData.Instance.AddMessage("IMAP server disconnected.")
 
             retVal = ImportError.ConnectionLost
-            recordError(My.Resources.Resources.err_imap_conn_lost, My.Resources.Resources.subject & mail.Subject & My.Resources.Resources.sender & mail.Sender.SMTPAddress)
+            recordError(My.Resources.Resources.err_imap_conn_lost, My.Resources.Resources.subject & mail.Subject & My.Resources.Resources.sender & mail.Sender?.SMTPAddress)
 
         Catch ex As MailKit.Net.Imap.ImapProtocolException
             DebugData.Instance.AddMessage("IMAP server disconnected.")
 
             retVal = ImportError.ConnectionLost
-            recordError(My.Resources.Resources.err_imap_conn_lost, My.Resources.Resources.subject & mail.Subject & My.Resources.Resources.sender & mail.Sender.SMTPAddress)
+            recordError(My.Resources.Resources.err_imap_conn_lost, My.Resources.Resources.subject & mail.Subject & My.Resources.Resources.sender & mail.Sender?.SMTPAddress)
 
         Catch ex As IOException
             DebugData.Instance.AddMessage(ex.Message)
             retVal = ImportError.IOError
-            recordError(My.Resources.Resources.err_failed_read_email, My.Resources.Resources.subject & mail.Subject & My.Resources.Resources.sender & mail.Sender.SMTPAddress)
+            recordError(My.Resources.Resources.err_failed_read_email, My.Resources.Resources.subject & mail.Subject & My.Resources.Resources.sender & mail.Sender?.SMTPAddress)
 
         Catch ex As Exception
             DebugData.Instance.AddMessage(ex.Message)
             retVal = ImportError.Unknown
-            recordError(My.Resources.Resources.err_general_error, My.Resources.Resources.subject & mail.Subject & My.Resources.Resources.sender & mail.Sender.SMTPAddress)
+            recordError(My.Resources.Resources.err_general_error, My.Resources.Resources.subject & mail.Subject & My.Resources.Resources.sender & mail.Sender?.SMTPAddress)
         End Try
 
         Try

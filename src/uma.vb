@@ -13,7 +13,7 @@ Module Uma
     Public userLanguage As String = ""
     Public Function downloadEmlFromUma(sessionId As String, token As String, emailId As String, emailFolder As String, umaAddress As String) As String
         Dim content As String
-        Dim emlHttpCommand As String = "https://" & umaAddress & "/getdocument.cgi?sessionid=" & sessionId & "&token=" & token & "&command=getemail" + "&uid=" & emailId & "&mimeid=" & "&folder=" & emailFolder & "&filename=" & emailId & ".eml"
+        Dim emlHttpCommand As String = "https://" & umaAddress & "/getdocument.cgi?sessionid=" & sessionId & "&token=" & token & "&command=getemail" + "&uid=" & emailId & "&mimeid=" & "&folder=" & Uri.EscapeDataString(emailFolder) & "&filename=" & emailId & ".eml"
         content = sendHttpRequest(emlHttpCommand)
 
         Return content
@@ -94,6 +94,7 @@ Module Uma
             ElseIf response.StatusCode = System.Net.HttpStatusCode.NotFound Then
                 returnContent = "404"
             End If
+            If response IsNot Nothing Then response.Close()
 
         End Try
         DebugData.Instance.AddMessage("Recv: " & returnContent)
@@ -168,6 +169,7 @@ Module Uma
             ElseIf response.StatusCode = System.Net.HttpStatusCode.NotFound Then
                 returnContent = "404"
             End If
+            If response IsNot Nothing Then response.Close()
         End Try
         DebugData.Instance.AddMessage("Recv: " & returnContent)
         Return returnContent
@@ -264,12 +266,13 @@ Module Uma
     Public Function Reconnect() As MailKit.Net.Imap.ImapClient
         Dim NewConn As New MailKit.Net.Imap.ImapClient
         Try
-            NewConn.Connect(UmaSettings.umaHostAddress(), 993, SecureSocketOptions.SslOnConnect, Nothing)
             NewConn.ServerCertificateValidationCallback = AddressOf AcceptAllCertifications
+            NewConn.Connect(UmaSettings.umaHostAddress(), 993, SecureSocketOptions.SslOnConnect, Nothing)
             NewConn.Authenticate(UmaSettings.userName(), UmaSettings.userPassword(), Nothing)
 
         Catch e As Exception
             DebugData.Instance.AddMessage(e.Message)
+            NewConn.Dispose()
             Return Nothing
         End Try
         Return NewConn

@@ -87,10 +87,11 @@ Namespace Redemption
             End Get
         End Property
 
+        ''' <summary>Nothing for a mail without a sender, such as a draft.</summary>
         Public ReadOnly Property Sender As RDOAddressEntry
             Get
                 Dim from = Message().From.Mailboxes.FirstOrDefault()
-                Return New RDOAddressEntry With {.SMTPAddress = If(from Is Nothing, "", from.Address)}
+                Return If(from Is Nothing, Nothing, New RDOAddressEntry With {.SMTPAddress = from.Address})
             End Get
         End Property
 

@@ -85,26 +85,40 @@ Public Class AddinTests
         Assert.Equal("", My.Settings.HostAddress)
     End Sub
 
+    ''' <summary>Imports one item against the tiny IMAP server of answer.</summary>
+    Private Function importAgainstAnswer(refusal As String, item As OutlookItem, reported As List(Of String)) As UmaImporter
+        Dim listener As New TcpListener(IPAddress.Parse("127.0.0.2"), 993)
+        listener.Start()
+        Dim answerer As New Thread(Sub() answer(listener, refusal)) With {.IsBackground = True}
+        answerer.Start()
+        UseStandIn("127.0.0.2")
+        app.ActiveExplorer().Selection = New Selection({item})
+        Try
+            Return import(Sub(info)
+                              AddHandler info.importer.ErrorHappened, Sub(msg) reported.Add(msg)
+                              info.RunImport(app.ActiveExplorer().Selection)
+                              ' The importer waits until the user ignores an error.
+                              If refusal <> "" Then
+                                  WaitFor(Function() info.IgnoreButton.Visible)
+                                  info.IgnoreButton.PerformClick()
+                              End If
+                          End Sub)
+        Finally
+            listener.Stop()
+        End Try
+    End Function
+
     <Fact>
     Public Sub RefusedUploadIsCountedAndReported()
+        ' A draft has no sender.
+        Dim draft = Path.Combine(Path.GetTempPath(), "draft.eml")
+        File.WriteAllText(draft, "Subject: Draft" & vbCrLf & vbCrLf & "not sent yet" & vbCrLf)
         For Each refusal In {"Invalid license", "Mailbox is full"}
-            Dim listener As New TcpListener(IPAddress.Parse("127.0.0.2"), 993)
-            listener.Start()
-            Dim answerer As New Thread(Sub() answer(listener, refusal))
-            answerer.Start()
-            UseStandIn("127.0.0.2")
-            app.ActiveExplorer().Selection = New Selection(root.Items.Cast(Of OutlookItem)().Take(1))
             Dim reported As New List(Of String)
+            Dim item = If(refusal = "Invalid license", root.Items.Cast(Of OutlookItem)().First(), New OutlookItem(draft))
 
-            Dim importer = import(Sub(info)
-                                      AddHandler info.importer.ErrorHappened, Sub(msg) reported.Add(msg)
-                                      info.RunImport(app.ActiveExplorer().Selection)
-                                      ' The importer waits until the user ignores the error.
-                                      WaitFor(Function() info.IgnoreButton.Visible)
-                                      info.IgnoreButton.PerformClick()
-                                  End Sub)
+            Dim importer = importAgainstAnswer(refusal, item, reported)
 
-            listener.Stop()
             Assert.Equal(0, importer.successCnt)
             Assert.Equal(1, importer.failedCnt)
             Dim expected = If(refusal = "Invalid license", My.Resources.err_email_upload_failed_license_error, My.Resources.err_email_upload_failed)
@@ -112,7 +126,19 @@ Public Class AddinTests
         Next
     End Sub
 
-    ''' <summary>A tiny IMAP server over TLS that takes the login and refuses each APPEND.</summary>
+    <Fact>
+    Public Sub UploadWithoutUidIsCountedAsFailed()
+        Dim reported As New List(Of String)
+
+        Dim importer = importAgainstAnswer("", root.Items.Cast(Of OutlookItem)().First(), reported)
+
+        Assert.Equal(0, importer.successCnt)
+        Assert.Equal(1, importer.failedCnt)
+        Assert.Empty(reported)
+    End Sub
+
+    ''' <summary>A tiny IMAP server over TLS that takes the login and refuses each APPEND, or with
+    ''' no refusal takes it without the UID that a server of UIDPLUS would give.</summary>
     Private Sub answer(listener As TcpListener, refusal As String)
         Using client = listener.AcceptTcpClient(), tls As New SslStream(client.GetStream())
             tls.AuthenticateAsServer(New X509Certificate2(Path.Combine(RunFolder, "cert.p12"), ""))
@@ -131,7 +157,7 @@ Public Class AddinTests
                     Dim message(CInt(literal.Groups(1).Value) - 1) As Char
                     reader.ReadBlock(message, 0, message.Length)
                     reader.ReadLine()
-                    writer.WriteLine(tag & " NO " & refusal)
+                    writer.WriteLine(tag & If(refusal = "", " OK done", " NO " & refusal))
                 Else
                     writer.WriteLine(tag & " OK done")
                 End If

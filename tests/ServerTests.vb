@@ -58,6 +58,12 @@ Public Class ServerTests
         Assert.Equal("import", folder.Name)
         conn.Disconnect(True)
 
+        ' A reconnect during an import, before any web call has set the process-wide callback.
+        Net.ServicePointManager.ServerCertificateValidationCallback = Nothing
+        conn = Uma.Reconnect()
+        Assert.True(conn IsNot Nothing AndAlso conn.IsAuthenticated)
+        conn.Disconnect(True)
+
         UmaSettings.setUserPassword("wrong")
         Assert.Equal(ConnError.UmaWrongCredentials, Uma.connectImap(conn))
 
