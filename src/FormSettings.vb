@@ -204,9 +204,9 @@ Public Class FormSettings
 
         Try
             Using client As WebClient = New WebClient(30000)
-                'ignore invalid ssl certificate error
+                'check the server's certificate, asking the user where it isn't trusted
                 Net.ServicePointManager.ServerCertificateValidationCallback =
-                        New Net.Security.RemoteCertificateValidationCallback(AddressOf Uma.AcceptAllCertifications)
+                        New Net.Security.RemoteCertificateValidationCallback(AddressOf Uma.ValidateServerCertificate)
                 Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.SystemDefault
 
                 Dim content As String = client.DownloadString(urlRequest)

@@ -46,7 +46,7 @@ Module Uma
     Public Function sendHttpRequest(url As String) As String
         DebugData.Instance.AddMessage("Send: " & Split(url, "?")(0))
         ' Help: https://stackoverflow.com/questions/2859790/the-request-was-aborted-could-not-create-ssl-tls-secure-channel
-        ServicePointManager.ServerCertificateValidationCallback = AddressOf AcceptAllCertifications
+        ServicePointManager.ServerCertificateValidationCallback = AddressOf ValidateServerCertificate
         ' Wir verwenden das maximale SSL/TLS welches unterstützt wird
         ServicePointManager.SecurityProtocol = SecurityProtocolType.SystemDefault
         ' 1. Daten aufbereiten ("Connection URL")
@@ -105,7 +105,7 @@ Module Uma
         DebugData.Instance.AddMessage("Send: " & Split(url, "?")(0))
         DebugData.Instance.AddMessage("Post: " & Len(postData) & " characters")
         ' Help: https://stackoverflow.com/questions/2859790/the-request-was-aborted-could-not-create-ssl-tls-secure-channel
-        ServicePointManager.ServerCertificateValidationCallback = AddressOf AcceptAllCertifications
+        ServicePointManager.ServerCertificateValidationCallback = AddressOf ValidateServerCertificate
         ' Wir verwenden das maximale SSL/TLS welches unterstützt wird
         ServicePointManager.SecurityProtocol = SecurityProtocolType.SystemDefault
         ' 1. Daten aufbereiten ("Connection URL")
@@ -175,23 +175,23 @@ Module Uma
         Return returnContent
     End Function
 
-    Public Function AcceptAllCertifications(sender As Object, certification As X509Certificate,
-                                            chain As X509Chain, policyErrors As SslPolicyErrors) As Boolean
+    Public Function ValidateServerCertificate(sender As Object, certificate As X509Certificate,
+                                              chain As X509Chain, policyErrors As SslPolicyErrors) As Boolean
         If policyErrors = SslPolicyErrors.None Then
             DebugData.Instance.AddMessage("Certificate is trusted!")
             Return True
         End If
         Dim trustIssuer = UmaSettings.trustIssuer()
-        If trustIssuer <> "" AndAlso (trustIssuer = certification.Issuer And UmaSettings.trustCertificateExpireDate = certification.GetExpirationDateString) Then
+        If trustIssuer <> "" AndAlso (trustIssuer = certificate.Issuer And UmaSettings.trustCertificateExpireDate = certificate.GetExpirationDateString) Then
             DebugData.Instance.AddMessage("Certificate is valid!")
             Return True
         End If
         ' system certificate is not valid or user wants to override
-        Dim acceptCertificateForm = New FormAcceptCertificate(certification)
+        Dim acceptCertificateForm = New FormAcceptCertificate(certificate)
         acceptCertificateForm.ShowDialog()
         If acceptCertificateForm.userTrustIssuer And acceptCertificateForm.userAccepted Then
-            UmaSettings.setTrustIssuer(certification.Issuer)
-            UmaSettings.setTrustCertificateExpireDate(certification.GetExpirationDateString)
+            UmaSettings.setTrustIssuer(certificate.Issuer)
+            UmaSettings.setTrustCertificateExpireDate(certificate.GetExpirationDateString)
         Else
             UmaSettings.clearTrustIssuer()
             UmaSettings.clearTrustCertificateExpireDate()
@@ -236,7 +236,7 @@ Module Uma
             umaPassword = userCredentialsForm.userPassword()
         End If
         Dim mailkitImapImapClient As New ImapClient
-        mailkitImapImapClient.ServerCertificateValidationCallback = AddressOf AcceptAllCertifications
+        mailkitImapImapClient.ServerCertificateValidationCallback = AddressOf ValidateServerCertificate
         Try
             mailkitImapImapClient.Connect(umaAddress, 993, SecureSocketOptions.SslOnConnect, Nothing)
             mailkitImapImapClient.Authenticate(umaUser, umaPassword, Nothing)
@@ -266,7 +266,7 @@ Module Uma
     Public Function Reconnect() As MailKit.Net.Imap.ImapClient
         Dim NewConn As New MailKit.Net.Imap.ImapClient
         Try
-            NewConn.ServerCertificateValidationCallback = AddressOf AcceptAllCertifications
+            NewConn.ServerCertificateValidationCallback = AddressOf ValidateServerCertificate
             NewConn.Connect(UmaSettings.umaHostAddress(), 993, SecureSocketOptions.SslOnConnect, Nothing)
             NewConn.Authenticate(UmaSettings.userName(), UmaSettings.userPassword(), Nothing)
 

@@ -73,6 +73,6 @@ Public Class ServerTests
 
     <Fact>
     Public Sub TrustedIssuerAndExpiryAreTakenWithoutADialog()
-        Assert.True(Uma.AcceptAllCertifications(Nothing, Certificate, Nothing, SslPolicyErrors.RemoteCertificateChainErrors))
+        Assert.True(Uma.ValidateServerCertificate(Nothing, Certificate, Nothing, SslPolicyErrors.RemoteCertificateChainErrors))
     End Sub
 End Class

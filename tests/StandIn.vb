@@ -19,7 +19,7 @@ Module StandIn
     Public Const Password As String = "anna-secret"
 
     ''' <summary>Stores the stand-in's address and user, and trusts its certificate the way
-    ''' AcceptAllCertifications keeps a trusted issuer, so that no dialog opens.</summary>
+    ''' ValidateServerCertificate keeps a trusted issuer, so that no dialog opens.</summary>
     Public Sub UseStandIn(Optional host As String = "localhost")
         UmaSettings.setUmaHostAddress(host)
         UmaSettings.setUsername(User)
