@@ -235,28 +235,28 @@ Module Uma
             umaUser = userCredentialsForm.userName()
             umaPassword = userCredentialsForm.userPassword()
         End If
-        Dim mailkitImapImapClient As New ImapClient
-        mailkitImapImapClient.ServerCertificateValidationCallback = AddressOf ValidateServerCertificate
+        Dim imapClient As New ImapClient
+        imapClient.ServerCertificateValidationCallback = AddressOf ValidateServerCertificate
         Try
-            mailkitImapImapClient.Connect(umaAddress, 993, SecureSocketOptions.SslOnConnect, Nothing)
-            mailkitImapImapClient.Authenticate(umaUser, umaPassword, Nothing)
-            conn = mailkitImapImapClient
+            imapClient.Connect(umaAddress, 993, SecureSocketOptions.SslOnConnect, Nothing)
+            imapClient.Authenticate(umaUser, umaPassword, Nothing)
+            conn = imapClient
         Catch ex As MailKit.Security.AuthenticationException
-            If mailkitImapImapClient.IsConnected Then
-                mailkitImapImapClient.Disconnect(True, Nothing)
+            If imapClient.IsConnected Then
+                imapClient.Disconnect(True, Nothing)
             End If
             Return ConnError.UmaWrongCredentials
         Catch ex As System.Net.Sockets.SocketException
             DebugData.Instance.AddMessage("Socket Exception.")
-            If mailkitImapImapClient.IsConnected Then
-                mailkitImapImapClient.Disconnect(True, Nothing)
+            If imapClient.IsConnected Then
+                imapClient.Disconnect(True, Nothing)
             End If
             Return ConnError.UmaSocketError
         Catch ex As Exception
             DebugData.Instance.AddMessage("Imap connection counldn't be established because of an exception.")
             DebugData.Instance.AddMessage(ex.Message)
-            If mailkitImapImapClient.IsConnected Then
-                mailkitImapImapClient.Disconnect(True, Nothing)
+            If imapClient.IsConnected Then
+                imapClient.Disconnect(True, Nothing)
             End If
             Return ConnError.Unknown
         End Try
