@@ -199,7 +199,7 @@ Public Class FormImportInfo
         Me.SkipCntLabel.Text = (Me.totalCount - (importer.successCnt + importer.failedCnt)).ToString() & " E-mail(s)"
         Me.FailCntLabel.Text = importer.failedCnt.ToString() & " E-mail(s)"
         Me.EndLabel.Text &= DateTime.Now.ToString("HH:mm:ss")
-        importer.imapDisconnet()
+        importer.imapDisconnect()
         Cursor.Current = Cursors.Arrow
     End Sub
 

@@ -90,7 +90,7 @@ Public Class UmaImporter
 
                     'connection to UMA server is lost. Reconnect.
                     If ok = ImportError.ConnectionLost Then
-                        imapDisconnet()
+                        imapDisconnect()
                         imapConn = Uma.Reconnect()
                         If imapConn IsNot Nothing Then
                             Uma.getUmaImportFolder(imapConn, umaImportFolder)
@@ -250,7 +250,7 @@ Public Class UmaImporter
                 End If
                 'connection to UMA server is lost. Reconnect.
                 If result = ImportError.ConnectionLost Then
-                    imapDisconnet()
+                    imapDisconnect()
                     imapConn = Uma.Reconnect()
                     If imapConn IsNot Nothing Then
                         Uma.getUmaImportFolder(imapConn, umaImportFolder)
@@ -264,7 +264,7 @@ Public Class UmaImporter
         End If
     End Sub
 
-    Public Sub imapDisconnet()
+    Public Sub imapDisconnect()
         If imapConn IsNot Nothing Then imapConn.Disconnect(True)
     End Sub
 
