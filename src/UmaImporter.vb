@@ -79,7 +79,7 @@ Public Class UmaImporter
                     rdoOneItem = rdoFolder.Items.Item(i)
                 Catch ex As Exception
                     DebugData.Instance.AddMessage(ex.Message)
-                    recordError(My.Resources.Resources.err_cant_read_email_from_outlook, "")
+                    recordError(My.Resources.err_cant_read_email_from_outlook, "")
                 End Try
 
                 If rdoOneItem IsNot Nothing AndAlso rdoOneItem.MessageClass.Contains("IPM.Note") Then
@@ -154,32 +154,32 @@ Public Class UmaImporter
             retVal = parseCommandErrorResponse(ex.ResponseText)
 
             If retVal <> ImportError.AppendFailed And retVal <> ImportError.None Then
-                recordError(My.Resources.Resources.err_email_upload_failed_license_error, My.Resources.Resources.subject & mail.Subject & My.Resources.Resources.sender & mail.Sender?.SMTPAddress)
+                recordError(My.Resources.err_email_upload_failed_license_error, My.Resources.subject & mail.Subject & My.Resources.sender & mail.Sender?.SMTPAddress)
             Else
-                recordError(My.Resources.Resources.err_email_upload_failed, My.Resources.Resources.subject & mail.Subject & My.Resources.Resources.sender & mail.Sender?.SMTPAddress)
+                recordError(My.Resources.err_email_upload_failed, My.Resources.subject & mail.Subject & My.Resources.sender & mail.Sender?.SMTPAddress)
             End If
 
         Catch ex As MailKit.ServiceNotConnectedException
             DebugData.Instance.AddMessage("IMAP server disconnected.")
 
             retVal = ImportError.ConnectionLost
-            recordError(My.Resources.Resources.err_imap_conn_lost, My.Resources.Resources.subject & mail.Subject & My.Resources.Resources.sender & mail.Sender?.SMTPAddress)
+            recordError(My.Resources.err_imap_conn_lost, My.Resources.subject & mail.Subject & My.Resources.sender & mail.Sender?.SMTPAddress)
 
         Catch ex As MailKit.Net.Imap.ImapProtocolException
             DebugData.Instance.AddMessage("IMAP server disconnected.")
 
             retVal = ImportError.ConnectionLost
-            recordError(My.Resources.Resources.err_imap_conn_lost, My.Resources.Resources.subject & mail.Subject & My.Resources.Resources.sender & mail.Sender?.SMTPAddress)
+            recordError(My.Resources.err_imap_conn_lost, My.Resources.subject & mail.Subject & My.Resources.sender & mail.Sender?.SMTPAddress)
 
         Catch ex As IOException
             DebugData.Instance.AddMessage(ex.Message)
             retVal = ImportError.IOError
-            recordError(My.Resources.Resources.err_failed_read_email, My.Resources.Resources.subject & mail.Subject & My.Resources.Resources.sender & mail.Sender?.SMTPAddress)
+            recordError(My.Resources.err_failed_read_email, My.Resources.subject & mail.Subject & My.Resources.sender & mail.Sender?.SMTPAddress)
 
         Catch ex As Exception
             DebugData.Instance.AddMessage(ex.Message)
             retVal = ImportError.Unknown
-            recordError(My.Resources.Resources.err_general_error, My.Resources.Resources.subject & mail.Subject & My.Resources.Resources.sender & mail.Sender?.SMTPAddress)
+            recordError(My.Resources.err_general_error, My.Resources.subject & mail.Subject & My.Resources.sender & mail.Sender?.SMTPAddress)
         End Try
 
         Try
@@ -272,22 +272,22 @@ Public Class UmaImporter
         Dim errstr As String = ""
         Select Case err
             Case ConnError.OutlookImportDeactivated
-                errstr = My.Resources.Resources.err_plugin_deactivated
+                errstr = My.Resources.err_plugin_deactivated
 
             Case ConnError.OutlookNotConnected
-                errstr = My.Resources.Resources.err_cant_connect_outlook_store
+                errstr = My.Resources.err_cant_connect_outlook_store
 
             Case ConnError.UmaImportFolderIsNothing
-                errstr = My.Resources.Resources.err_uma_user_inbox
+                errstr = My.Resources.err_uma_user_inbox
 
             Case ConnError.UmaWrongCredentials
-                errstr = My.Resources.Resources.err_wrong_credentials
+                errstr = My.Resources.err_wrong_credentials
 
             Case ConnError.Unknown
-                errstr = My.Resources.Resources.err_unknown_error
+                errstr = My.Resources.err_unknown_error
 
             Case ConnError.UmaSocketError
-                errstr = My.Resources.Resources.err_uma_server_not_connected
+                errstr = My.Resources.err_uma_server_not_connected
             Case Else
                 errstr = ""
         End Select
