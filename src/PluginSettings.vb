@@ -39,10 +39,9 @@ Public Class PluginSettings
         Return CStr(My.Computer.Registry.GetValue(regKey, registryKey, defaultValue))
     End Function
 
-    Public Sub SetRegistryValue(registryKey As String, Optional defaultValue As String = "")
-        ' Despite its name, defaultValue is the value that gets written. SetValue creates the key
-        ' if it is missing.
-        My.Computer.Registry.SetValue(regKey, registryKey, defaultValue)
+    Public Sub SetRegistryValue(registryKey As String, Optional value As String = "")
+        ' SetValue creates the key if it is missing.
+        My.Computer.Registry.SetValue(regKey, registryKey, value)
     End Sub
 
     Public Property CryptKey As String
