@@ -1,6 +1,6 @@
 Public Class FormImportConfirm
 
-    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles YesButton.Click
+    Private Sub YesButton_Click(sender As Object, e As EventArgs) Handles YesButton.Click
 
         ' Setting DialogResult closes the modal dialog; ShowDialog then returns Yes.
         Me.DialogResult = DialogResult.Yes

@@ -89,13 +89,13 @@ Public Class FormSettings
         UmaSettings.clearUserPassword()
     End Sub
 
-    Private Sub btnShowCrt_Click(sender As Object, e As EventArgs) Handles cmdShow.Click
+    Private Sub cmdShow_Click(sender As Object, e As EventArgs) Handles cmdShow.Click
 
         MessageBox.Show(UmaSettings.trustIssuer)
 
     End Sub
 
-    Private Sub Button2_Click(sender As Object, e As EventArgs) Handles cmdInfo.Click
+    Private Sub cmdInfo_Click(sender As Object, e As EventArgs) Handles cmdInfo.Click
 
         Dim fInfo As New FormInformation()
         fInfo.ShowDialog()
@@ -106,14 +106,14 @@ Public Class FormSettings
 
         Dim noConnection As String = "Can't connect to host."
         Dim noUMA As String = "Host is not an UMA."
-        Dim invalidHost As String = "Invalid credentials!"
+        Dim invalidCredentials As String = "Invalid credentials!"
         Dim noJSON As String = "Invalid credentials!"
         Dim successful As String = "User data check successfully."
 
         If System.Globalization.CultureInfo.CurrentCulture.TwoLetterISOLanguageName.ToLower = "de" Then
             noConnection = "Keine Verbindung zum Host."
             noUMA = "Host ist keine UMA."
-            invalidHost = "Benutzerdaten sind falsch!"
+            invalidCredentials = "Benutzerdaten sind falsch!"
             noJSON = "Ungültige Antwort!"
             successful = "Benutzerdaten wurden erfolgreich überprüft."
         End If
@@ -162,7 +162,7 @@ Public Class FormSettings
             Else
                 Cursor.Current = Cursors.Arrow
                 If js.Contains("credentials") Then
-                    MessageBox.Show(invalidHost)
+                    MessageBox.Show(invalidCredentials)
                 End If
             End If
         End If

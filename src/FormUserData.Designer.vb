@@ -24,7 +24,7 @@ Partial Class FormUserData
     Private Sub InitializeComponent()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(FormUserData))
         Me.GroupBox1 = New System.Windows.Forms.GroupBox()
-        Me.cbSavaCredentials = New System.Windows.Forms.CheckBox()
+        Me.cbSaveCredentials = New System.Windows.Forms.CheckBox()
         Me.txtPassword = New System.Windows.Forms.TextBox()
         Me.txtUserName = New System.Windows.Forms.TextBox()
         Me.Label2 = New System.Windows.Forms.Label()
@@ -37,7 +37,7 @@ Partial Class FormUserData
         'GroupBox1
         '
         resources.ApplyResources(Me.GroupBox1, "GroupBox1")
-        Me.GroupBox1.Controls.Add(Me.cbSavaCredentials)
+        Me.GroupBox1.Controls.Add(Me.cbSaveCredentials)
         Me.GroupBox1.Controls.Add(Me.txtPassword)
         Me.GroupBox1.Controls.Add(Me.txtUserName)
         Me.GroupBox1.Controls.Add(Me.Label2)
@@ -45,11 +45,11 @@ Partial Class FormUserData
         Me.GroupBox1.Name = "GroupBox1"
         Me.GroupBox1.TabStop = False
         '
-        'cbSavaCredentials
+        'cbSaveCredentials
         '
-        resources.ApplyResources(Me.cbSavaCredentials, "cbSavaCredentials")
-        Me.cbSavaCredentials.Name = "cbSavaCredentials"
-        Me.cbSavaCredentials.UseVisualStyleBackColor = True
+        resources.ApplyResources(Me.cbSaveCredentials, "cbSaveCredentials")
+        Me.cbSaveCredentials.Name = "cbSaveCredentials"
+        Me.cbSaveCredentials.UseVisualStyleBackColor = True
         '
         'txtPassword
         '
@@ -105,7 +105,7 @@ Partial Class FormUserData
     Friend WithEvents txtUserName As TextBox
     Friend WithEvents Label2 As Label
     Friend WithEvents Label1 As Label
-    Friend WithEvents cbSavaCredentials As CheckBox
+    Friend WithEvents cbSaveCredentials As CheckBox
     Friend WithEvents cmdCancel As Button
     Friend WithEvents cmdOk As Button
 End Class

@@ -5,8 +5,8 @@ Public Class FormUserData
         Me.Close()
     End Sub
 
-    Private Sub ProgressOkAction()
-        If (cbSavaCredentials.Checked = True) Then
+    Private Sub ProcessOkAction()
+        If (cbSaveCredentials.Checked = True) Then
             UmaSettings.setUsername(txtUserName.Text)
             UmaSettings.setUserPassword(txtPassword.Text)
         End If
@@ -14,12 +14,12 @@ Public Class FormUserData
     End Sub
 
     Public Sub disableSaveCredentials()
-        cbSavaCredentials.Checked = False
-        cbSavaCredentials.Enabled = False
+        cbSaveCredentials.Checked = False
+        cbSaveCredentials.Enabled = False
     End Sub
 
     Private Sub cmdOk_Click(sender As Object, e As EventArgs) Handles cmdOk.Click
-        ProgressOkAction()
+        ProcessOkAction()
     End Sub
 
     Public Sub setUserName(userName As String)
@@ -45,7 +45,7 @@ Public Class FormUserData
         Me.Location = New Point(x, y)
     End Sub
 
-    Private Sub txtUserName_TextChanged(sender As Object, e As KeyEventArgs) Handles txtUserName.KeyUp
+    Private Sub txtUserName_KeyUp(sender As Object, e As KeyEventArgs) Handles txtUserName.KeyUp
         If (e.KeyCode = Keys.Enter) Then
             txtPassword.Focus()
         End If
@@ -53,7 +53,7 @@ Public Class FormUserData
 
     Private Sub txtPassword_KeyUp(sender As Object, e As KeyEventArgs) Handles txtPassword.KeyUp
         If (e.KeyCode = Keys.Enter) Then
-            ProgressOkAction()
+            ProcessOkAction()
         End If
     End Sub
 End Class
