@@ -63,21 +63,21 @@ Partial Public Class OWebBrowser
         ' child's class name depends on the version: AfxWnd up to 9, AfxWndA for 10, AfxWndW for
         ' 11 and 12.
         If OutlookVersion.Major < 14 Then
-            hwndParent = MSDynamic.FindWindowEx(hwndParent, IntPtr.Zero, "rctrl_renwnd32", vbNullString)
+            hwndParent = NativeMethods.FindWindowEx(hwndParent, IntPtr.Zero, "rctrl_renwnd32", vbNullString)
             If OutlookVersion.Major <= 9 Then
-                hwndParent = MSDynamic.FindWindowEx(hwndParent, IntPtr.Zero, "AfxWnd", vbNullString)
+                hwndParent = NativeMethods.FindWindowEx(hwndParent, IntPtr.Zero, "AfxWnd", vbNullString)
             ElseIf OutlookVersion.Major = 10 Then
-                hwndParent = MSDynamic.FindWindowEx(hwndParent, IntPtr.Zero, "AfxWndA", vbNullString)
+                hwndParent = NativeMethods.FindWindowEx(hwndParent, IntPtr.Zero, "AfxWndA", vbNullString)
             ElseIf OutlookVersion.Major = 11 OrElse OutlookVersion.Major = 12 Then
-                hwndParent = MSDynamic.FindWindowEx(hwndParent, IntPtr.Zero, "AfxWndW", vbNullString)
+                hwndParent = NativeMethods.FindWindowEx(hwndParent, IntPtr.Zero, "AfxWndW", vbNullString)
             End If
         End If
 
-        Dim hShellObj As IntPtr = MSDynamic.FindWindowEx(hwndParent, IntPtr.Zero, "Shell Embedding", vbNullString)
+        Dim hShellObj As IntPtr = NativeMethods.FindWindowEx(hwndParent, IntPtr.Zero, "Shell Embedding", vbNullString)
         If hShellObj <> IntPtr.Zero Then
-            If bNoForce = False OrElse (bNoForce AndAlso MSDynamic.IsWindowVisible(hShellObj)) Then
-                Dim hShellView As IntPtr = MSDynamic.FindWindowEx(hShellObj, IntPtr.Zero, "Shell DocObject View", vbNullString)
-                Dim hIE As IntPtr = MSDynamic.FindWindowEx(hShellView, IntPtr.Zero, "Internet Explorer_Server", vbNullString)
+            If bNoForce = False OrElse (bNoForce AndAlso NativeMethods.IsWindowVisible(hShellObj)) Then
+                Dim hShellView As IntPtr = NativeMethods.FindWindowEx(hShellObj, IntPtr.Zero, "Shell DocObject View", vbNullString)
+                Dim hIE As IntPtr = NativeMethods.FindWindowEx(hShellView, IntPtr.Zero, "Internet Explorer_Server", vbNullString)
                 If hIE <> IntPtr.Zero Then
                     wnd = hIE
                 End If
@@ -90,14 +90,14 @@ Partial Public Class OWebBrowser
     Private Function GetHTMLWindow(ByVal window As IntPtr) As mshtml.IHTMLWindow2
         ' The registered message is the same id in every process, so the browser window answers it
         ' with an LRESULT that ObjectFromLresult turns back into its document.
-        Dim msg As UInteger = MSDynamic.RegisterWindowMessage("WM_HTML_GETOBJECT")
-        Dim res As IntPtr = MSDynamic.SendMessage(window, msg, IntPtr.Zero, IntPtr.Zero)
+        Dim msg As UInteger = NativeMethods.RegisterWindowMessage("WM_HTML_GETOBJECT")
+        Dim res As IntPtr = NativeMethods.SendMessage(window, msg, IntPtr.Zero, IntPtr.Zero)
         If res <> IntPtr.Zero Then
             Dim IID_IHTMLDocument As Guid = New Guid("332C4425-26CB-11D0-B483-00C04FD90119")
             Try
                 ' Any failure during the conversion is swallowed and yields Nothing.
                 ' getHtmlWindowObject turns that into NO_HTML_WINDOW.
-                Dim doc As mshtml.IHTMLDocument2 = DirectCast(MSDynamic.ObjectFromLresult(res, IID_IHTMLDocument, IntPtr.Zero), mshtml.IHTMLDocument2)
+                Dim doc As mshtml.IHTMLDocument2 = DirectCast(NativeMethods.ObjectFromLresult(res, IID_IHTMLDocument, IntPtr.Zero), mshtml.IHTMLDocument2)
                 If doc IsNot Nothing Then
                     Return doc.parentWindow
                 End If

@@ -1,6 +1,6 @@
 Imports System.Runtime.InteropServices
 
-Public Class MSDynamic
+Public Class NativeMethods
     <DllImport("user32.dll", CharSet:=CharSet.Auto)>
     Public Shared Function FindWindowEx(ByVal hwndParent As IntPtr, ByVal hwndChildAfter As IntPtr, ByVal lpszClass As String, ByVal lpszWindow As String) As IntPtr
     End Function
