@@ -135,11 +135,6 @@ Partial Public Class OWebBrowser
                     isIdle = False
                     Exit Do
                 Else
-                    htmlWindow2.execScript("oError=outlookAPI.error;", "javascript")
-                    Dim originalError As String = htmlWindow2.document.Script.GetType.InvokeMember("oError",
-                                                                          BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.GetProperty,
-                                                                          Nothing, htmlWindow2.document.Script, Nothing).ToString
-
                     ' The shown text comes from outlookAPI.error itself, run through parseError
                     ' for known cases.
                     MessageBox.Show(parseError(htmlWindow2.document.Script.outlookAPI.error.ToString))
@@ -207,11 +202,6 @@ Partial Public Class OWebBrowser
                 ElseIf readyState = "idle" Then
                     Return False
                 Else
-                    htmlWindow2.execScript("oError=outlookAPI.error;", "javascript")
-                    Dim originalError As String = htmlWindow2.document.Script.GetType.InvokeMember("oError",
-                                                                          BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.GetProperty,
-                                                                          Nothing, htmlWindow2.document.Script, Nothing).ToString
-
                     MessageBox.Show(parseError(htmlWindow2.document.Script.outlookAPI.error.ToString))
                     sessionId = ""
                     Return False
@@ -260,7 +250,6 @@ Partial Public Class OWebBrowser
                 End While
             End If
 
-            Dim debug As Boolean = DebugData.Instance.isDebugEnabled
             ' continueSession is sent only when the page reports offline. If the page is already
             ' idle, the existing session is kept and isIdle below confirms it.
             If isOffline() Then
@@ -438,7 +427,6 @@ Partial Public Class OWebBrowser
                 Return False
             End If
 
-            Dim debug As Boolean = DebugData.Instance.isDebugEnabled
             Dim user As String = UmaSettings.userName()
             ' Same escaping as in continueSession: backslashes first, then quotes, so user and
             ' password stay valid JavaScript string literals.
@@ -665,7 +653,7 @@ Partial Public Class OWebBrowser
         Catch
         End Try
 
-        Dim defaultStore As Outlook.NameSpace = Nothing
+        Dim session As Outlook.NameSpace = Nothing
         Dim pstList As Outlook.Stores = Nothing
         Dim store As Outlook.Store = Nothing
         Dim rootFolder As Outlook.MAPIFolder = Nothing
@@ -675,8 +663,8 @@ Partial Public Class OWebBrowser
 
         Try
             Dim currentFolder = OutlookApp.ActiveExplorer().CurrentFolder
-            defaultStore = OutlookApp.Session
-            pstList = defaultStore.Stores
+            session = OutlookApp.Session
+            pstList = session.Stores
             ' Outlook collections are 1-based, hence 1 To Count.
             For i As Integer = 1 To pstList.Count
                 store = pstList.Item(i)
@@ -736,8 +724,8 @@ Partial Public Class OWebBrowser
                 If Not pstList Is Nothing Then
                     Marshal.ReleaseComObject(pstList)
                 End If
-                If Not defaultStore Is Nothing Then
-                    Marshal.ReleaseComObject(defaultStore)
+                If Not session Is Nothing Then
+                    Marshal.ReleaseComObject(session)
                 End If
             Catch
                 MessageBox.Show("Error on free com objects")
